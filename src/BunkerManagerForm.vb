@@ -96,9 +96,9 @@ Public Class BunkerManagerForm
             arch_file_name = IO.Path.Combine(txtArchPath.Text, txtArchName.Text & ".fbkr")
             arch_file_password = txtPwd.Text
 
-            ' The form is hidden rather than closed, so the instance stays alive and the caller
-            ' can still read arch_file_name and arch_file_password.
-            Me.Hide()
+            ' Setting DialogResult ends the dialog and re-enables the owner, while the instance
+            ' stays alive and the caller can still read arch_file_name and arch_file_password.
+            Me.DialogResult = DialogResult.OK
         Catch ex As Exception
             ' The form is re-enabled only on failure, so the user can correct the input and retry.
             Me.Enabled = True
@@ -214,7 +214,7 @@ Public Class BunkerManagerForm
         If txtArcFileName.Text <> "" AndAlso IO.File.Exists(txtArcFileName.Text) Then
             arch_file_name = txtArcFileName.Text
             arch_file_password = txtPwd.Text
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 
@@ -235,6 +235,6 @@ Public Class BunkerManagerForm
         ' Empty strings tell the caller that nothing was chosen.
         arch_file_name = ""
         arch_file_password = ""
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

@@ -193,8 +193,8 @@ Public Class fArchContent
                 ' Normalize logical path and split into parts
                 Dim logicalDir As String = (Path.GetDirectoryName(NormalizeLogicalPath(entry.Name))) ' Solo cartella
                 ' GetDirectoryName gives Nothing for an empty path and "" for a bare file name.
-                ' Both mean the file sits at the root.
-                If logicalDir Is Nothing Then logicalDir = ""
+                ' Both mean the file sits at the root. Its separator is put back to "\".
+                logicalDir = If(logicalDir, "").Replace(Path.DirectorySeparatorChar, "\"c)
 
                 ' Files in the root need no folder node
                 If logicalDir = "" Then Continue For
@@ -343,8 +343,8 @@ Public Class fArchContent
                 ' they compare equal to an empty Tag. The first branch also needs the node text to
                 ' equal the archive file name. The "Search results" node also has Tag "", so it
                 ' fails that test, and the ElseIf then lists the root files with an empty Path
-                ' column.
-                If entryDir Is Nothing Then entryDir = ""
+                ' column. Its separator is put back to "\", as in the node Tags.
+                entryDir = If(entryDir, "").Replace(Path.DirectorySeparatorChar, "\"c)
 
                 ' If the folder is empty, add the file to the root node
                 If folderPath = "" _
@@ -712,7 +712,7 @@ Public Class fArchContent
                 Dim fullName As String = NormalizeLogicalPath(entry.Name)
                 Dim dirName As String = (Path.GetDirectoryName(fullName))   ' Path escluso
 
-                If dirName Is Nothing Then dirName = ""
+                dirName = If(dirName, "").Replace(Path.DirectorySeparatorChar, "\"c)
 
                 ' Insert file in TreeView creating also folders
                 Dim currentColl = resultsNode

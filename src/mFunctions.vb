@@ -129,6 +129,24 @@ Module mFunctions
   }
 
   Public IconCache As New Dictionary(Of String, Integer)
+
+  REM Chiede alla shell la piccola icona di ogni estensione comune
+  Public Sub LoadExtensionIcons()
+    For Each ext As String In {".txt", ".log", ".doc", ".docx", ".xls", ".xlsx", ".ppt", ".pptx", ".pdf", ".rtf", ".csv", ".xml", ".htm", ".html",
+                               ".jpg", ".jpeg", ".png", ".gif", ".bmp", ".mp3", ".wav", ".mp4", ".avi", ".zip", ".rar", ".7z", ".exe", ".dll", ".ini"}
+      ' A failing call leaves that extension without an icon and the start goes on.
+      Try
+        Dim shfi As New SHFILEINFO()
+        SHGetFileInfo(ext, FILE_ATTRIBUTE_NORMAL, shfi, CUInt(Marshal.SizeOf(shfi)), SHGFI_ICON Or SHGFI_SMALLICON Or SHGFI_USEFILEATTRIBUTES)
+        If shfi.hIcon <> IntPtr.Zero Then
+          FileIcons.Images.Add(Icon.FromHandle(shfi.hIcon).ToBitmap())
+          IconCache(ext) = FileIcons.Images.Count - 1
+        End If
+      Catch ex As Exception
+      End Try
+    Next
+  End Sub
+
   Public Function GetIconIndexByExtension(ByVal ext As String) As Integer
     ' Blank input and unknown extensions both give -1; lookups are lowercased, so keys must be
     ' stored lowercase.
@@ -188,7 +206,9 @@ Module mFunctions
 
     Dim lngSuccess As IntPtr
 
-    lngSuccess = ShellExecute(GetDesktopWindow(), "open", sFile, vbNullString, vbNullString, ShowMode)
+    ' Empty strings, not vbNullString: a Declare passes its strings by reference, which Mono's
+    ' marshaler cannot do with Nothing. ShellExecute reads "" as no parameters and the current folder.
+    lngSuccess = ShellExecute(GetDesktopWindow(), "open", sFile, "", "", ShowMode)
 
     ' ShellExecute returns a value above 32 on success and an error code otherwise; 31 means no
     ' program is associated, so the Open With dialog is offered instead.
