@@ -29,6 +29,12 @@ Public Class ContainerTests
         Return p
     End Function
 
+    Private Function Added(c As EncryptedContainer, name As String, length As Integer) As String
+        Dim p As String = NewFile(name, length)
+        c.AddFile(p, p)
+        Return p
+    End Function
+
     Private Function Watch(c As EncryptedContainer) As EncryptedContainer
         AddHandler c.ArchiveError, Sub(message, ex) _errors.Add(message)
         Return c
@@ -86,11 +92,9 @@ Public Class ContainerTests
     Public Sub FilesAreAddedListedAndExtractedByteForByte()
         ' 256 KiB buffer for the add, 4 MiB for the extraction: the keystream must not depend on the
         ' chunk sizes. 300,001 bytes is above the buffer and not a multiple of 16.
-        Dim big As String = NewFile("in/big.bin", 300001)
-        Dim small As String = NewFile("in/small.txt", 5)
         Dim c As EncryptedContainer = CreateAndOpen("f.fbkr", 4 * MB, 0)
-        c.AddFile(big, big)
-        c.AddFile(small, small)
+        Dim big As String = Added(c, "in/big.bin", 300001)
+        Dim small As String = Added(c, "in/small.txt", 5)
         c.Update()
         c.CloseContainer()
         Assert.True(c.OpenContainer(c.PathArchive, "secret"))
@@ -107,12 +111,10 @@ Public Class ContainerTests
 
     <Fact>
     Public Sub NamePresentOrTooLargeIsRefused()
-        Dim f As String = NewFile("dup.txt", 10)
-        Dim large As String = NewFile("large.bin", 2 * 1024 * 1024)
         Dim c As EncryptedContainer = CreateAndOpen("d.fbkr", 2 * MB)
-        c.AddFile(f, f)
+        Dim f As String = Added(c, "dup.txt", 10)
         c.AddFile(f, f.ToUpperInvariant())
-        c.AddFile(large, large)
+        Added(c, "large.bin", 2 * 1024 * 1024)
         Assert.Equal(1, c.FileCount)
         Assert.Equal(2, _errors.Count)
         Assert.StartsWith("Cannot add file: '", _errors(0))
@@ -133,20 +135,16 @@ Public Class ContainerTests
 
     <Fact>
     Public Sub DeletedFileAndFolderFreeSlotsThatAreReused()
-        Dim a As String = NewFile("a.bin", 5000)
-        Dim b As String = NewFile("dir/b.bin", 100)
-        Dim c2 As String = NewFile("dir/sub/c.bin", 100)
         Dim c As EncryptedContainer = CreateAndOpen("x.fbkr", 2 * MB)
-        c.AddFile(a, a)
-        c.AddFile(b, b)
-        c.AddFile(c2, c2)
+        Dim a As String = Added(c, "a.bin", 5000)
+        Added(c, "dir/b.bin", 100)
+        Added(c, "dir/sub/c.bin", 100)
         c.DeleteFile(a)
         c.DeleteFolder(Path.Combine(_dir, "dir"))
         c.Update()
         Assert.Equal(0, c.FileCount)
         Dim used As Long = c.DataUsed
-        Dim again As String = NewFile("again.bin", 3000)
-        c.AddFile(again, again)
+        Dim again As String = Added(c, "again.bin", 3000)
         Assert.Equal(used, c.DataUsed)
         Assert.Equal(1048576L, c.ListFiles().Single().Offset)
         c.ExtractFileToDisk(again, Path.Combine(_dir, "again.out"))
@@ -156,14 +154,10 @@ Public Class ContainerTests
 
     <Fact>
     Public Sub CompaqArchiveCopiesActiveFilesIntact()
-        Dim keep1 As String = NewFile("k1.bin", 70000)
-        Dim gone As String = NewFile("gone.bin", 9000)
-        Dim keep2 As String = NewFile("k2.bin", 17)
         Dim src As EncryptedContainer = CreateAndOpen("s.fbkr", 2 * MB)
-        src.AddFile(keep1, keep1)
-        src.AddFile(gone, gone)
-        src.AddFile(keep2, keep2)
-        src.DeleteFile(gone)
+        Dim keep1 As String = Added(src, "k1.bin", 70000)
+        src.DeleteFile(Added(src, "gone.bin", 9000))
+        Dim keep2 As String = Added(src, "k2.bin", 17)
         Dim dest As EncryptedContainer = CreateAndOpen("s.defrag.fbkr", 2 * MB)
         Assert.True(src.CompaqArchive(src, dest))
         dest.CloseContainer()
@@ -185,12 +179,10 @@ Public Class ContainerTests
     Public Sub UsageCountAndFragmentation()
         Dim c As EncryptedContainer = CreateAndOpen("u.fbkr", 3 * MB)
         Assert.Equal(0.0, c.FragmentationPercent)
-        Dim names As New List(Of String)
-        For i As Integer = 1 To 4
-            names.Add(NewFile("u" & i & ".bin", 4096 * i))
-            c.AddFile(names.Last(), names.Last())
+        For i As Integer = 1 To 3
+            Added(c, "u" & i & ".bin", 4096 * i)
         Next
-        c.DeleteFile(names(3))
+        c.DeleteFile(Added(c, "u4.bin", 16384))
         ' 4 entries, 3 active holding 24 KiB of 40 KiB used: |0.75 - 0.6| = 0.15.
         Dim usage = c.GetUsageInfo()
         Assert.Equal((2 * MB, 40960L, 2 * MB - 40960, 2 * MB - 40960 + 16384), usage)
