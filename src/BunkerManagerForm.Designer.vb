@@ -202,6 +202,7 @@ Partial Class BunkerManagerForm
         '
         txtPwdConf.Location = New Point(163, 16)
         txtPwdConf.Name = "txtPwdConf"
+        txtPwdConf.PasswordChar = "*"c
         txtPwdConf.Size = New Size(154, 23)
         txtPwdConf.TabIndex = 5
         '
@@ -209,6 +210,7 @@ Partial Class BunkerManagerForm
         '
         txtPwd.Location = New Point(3, 16)
         txtPwd.Name = "txtPwd"
+        txtPwd.PasswordChar = "*"c
         txtPwd.Size = New Size(154, 23)
         txtPwd.TabIndex = 4
         '

@@ -220,8 +220,8 @@ Public Class EncryptedContainer
 
 #Region " Crud Operations "
 
-    ''' <summary> Creates a new container "sizeBytes" with the default password. </summary>
-    Public Sub CreateContainer(path As String, sizeBytes As Long, Optional password As String = "password123", Optional ioBufferSize As Integer = DEF_IO_BUFFER, Optional bObfuscate As Boolean = True)
+    ''' <summary> Creates a new container "sizeBytes" with the given password. </summary>
+    Public Sub CreateContainer(path As String, sizeBytes As Long, password As String, Optional ioBufferSize As Integer = DEF_IO_BUFFER, Optional bObfuscate As Boolean = True)
         ' The bObfuscate flag decides whether the data area is filled with random data:
         ' - bObfuscate = False: _isObfuscated = False
         ' - bObfuscate = True:  _isObfuscated = True and the data area is overwritten with random bytes
@@ -430,10 +430,10 @@ Public Class EncryptedContainer
         Return h
     End Function
 
-    ''' <summary> Open an existing container "OpenContainer" with the default password. </summary>
+    ''' <summary> Open an existing container "OpenContainer" with the given password. </summary>
     Public Function OpenContainer(
         path As String,
-        Optional password As String = "password123",
+        password As String,
         Optional ioBufferSize As Integer = DEF_IO_BUFFER
     ) As Boolean
         Dim hasError As Boolean = False
@@ -650,7 +650,9 @@ Public Class EncryptedContainer
                 If b_stop_process Then Exit While
             End While
 
-            ' 6) Update header
+            ' 6) Update header: a file cut short by a stop or a short read keeps only its slot, as
+            '    a Deleted entry that later adds can reuse
+            If remaining > 0 Then fe2.State = EntryState.Deleted
             _headerEntries.Add(fe2)
 
             ' 7) No calls to flushing or further SaveHeaderInternal here.
@@ -1088,15 +1090,17 @@ Public Class EncryptedContainer
             ' 5) Overwrite the header area in place (_fs)
             '    Structure: [Length(4)][Nonce(12)][Cipher(len)][Tag(16)]
 
+            ' The block written from BOOT_SIZE is 4 + 12 + cipher.Length + 16 bytes and must end
+            ' before _dataStart, where file data begins. Each entry serializes to 59 bytes plus
+            ' its UTF-8 name, and the fixed fields take 25. With the 1 MiB minimum header, that
+            ' fits about 14,000 entries with 15-byte names. A larger header is not written.
+            If BOOT_SIZE + 4 + nonce.Length + cipher.Length + tag.Length > _dataStart Then Throw New IOException("The header area of the archive is full.")
+
             ' Positioning the stream right after the portion of the first BOOT_SIZE bytes
             _fs.Position = BOOT_SIZE
 
             ' 5.1) Write the ciphertext length (4 bytes prefix)
             Dim nb() As Byte = BitConverter.GetBytes(CUInt(cipher.Length))
-            ' The block written from BOOT_SIZE is 4 + 12 + cipher.Length + 16 bytes and must end
-            ' before _dataStart, where file data begins. Each entry serializes to 59 bytes plus
-            ' its UTF-8 name, and the fixed fields take 25. With the 1 MiB minimum header, that
-            ' fits about 14,000 entries with 15-byte names.
             _fs.Write(nb, 0, nb.Length)
 
             ' 5.2) Write GCM nonce (12 bytes)
@@ -1579,6 +1583,8 @@ EndReturn:
                             Return False
                         End If
                     End While
+                    aesSrc.Dispose()
+                    aesDst.Dispose()
                     ' Aggiungi il nuovo file entry al container di destinazione
                     dest._headerEntries.Add(newFe)
 
@@ -1592,6 +1598,8 @@ EndReturn:
             Next
             ' Finalizza: salva header
             dest.SaveHeaderInternal()
+            ' SaveHeaderInternal reports its own failure on dest and sets dest's Status to 0.
+            If dest.Status = 0 Then Return False
             ' dest's header is written once, after all files are copied, and src's header is not
             ' touched.
             src.Status = 1

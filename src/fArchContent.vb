@@ -91,8 +91,8 @@ Public Class fArchContent
         ' Open archive
         _bunker.OpenContainer(arch_file_name, arch_file_password, 4194304)
 
-        ' Only a successful open changes the icon and enables the controls; otherwise the form is
-        ' left as it was.
+        ' Only a successful open turns the icon green and enables the controls; otherwise the form
+        ' shows no archive open.
         If _bunker.Status = 1 Then
 
             ' Change command button icon
@@ -102,13 +102,21 @@ Public Class fArchContent
             mFunctions.ToolTipText(tvArch, "Drag and drop here!")
             lockControls(e_process_tp.e_stand_by)
 
+        Else
+
+            ' An archive open before was closed above: show none
+            cmdArchOpt.Image = My.Resources.CRIMSON
+            lockControls(e_process_tp.e_arch_closed)
+            tvArch.Nodes.Clear()
+            lvArch.Items.Clear()
+
         End If
 
     End Sub
 
     Private Sub LoadArchive()
 
-        If arch_file_name = "" Or arch_file_password = "" Then Exit Sub
+        If arch_file_name = "" Or arch_file_password = "" Or _bunker.Status <> 1 Then Exit Sub
 
         ' Load the archive content
         LoadTreeView()
@@ -636,7 +644,7 @@ Public Class fArchContent
         cmdExit.Left = panCmd.ClientSize.Width - cmdExit.Width
 
         ' Set the width and height of the SplitContainer
-        SplitContainer1.Width = Me.Width - SplitContainer1.Left
+        SplitContainer1.Width = ClientSize.Width - SplitContainer1.Left
         ' Uses panCmd.Top, so panCmd must be placed first. With the designer's 687x365 client area
         ' and a panCmd height of 68, panCmd.Top is 297, and the split container, starting at 52,
         ' gets 245.
@@ -896,11 +904,13 @@ Public Class fArchContent
 
                         Dim f As String = CStr(n.Tag)
 
-                        ' Declining this second question skips only the root. Other checked nodes
-                        ' in the list are still deleted.
+                        ' The root comes first and every other node lies below it, so declining
+                        ' this second question deletes nothing.
                         If String.IsNullOrEmpty(f) Then
                             If MSG_QUESTION("You selected the root of the archive." & vbCrLf & "Do you want to delete ALL files and folders in this container?") Then
                                 _bunker.DeleteFolder("")
+                            Else
+                                Exit For
                             End If
                         Else
                             _bunker.DeleteFolder(f)
@@ -1016,7 +1026,9 @@ Public Class fArchContent
                 For Each sn As TreeNode In checkedNodes
                     Dim folderPath As String = CStr(sn.Tag)
                     ' With the root node or the "Search results" node checked, folderPath is ""
-                    ' and every entry matches.
+                    ' and every entry matches. A folder's path ends with "\", so "Docs" does not
+                    ' take the files of "Docs2" or a "Docs.txt" beside it.
+                    If folderPath <> "" Then folderPath &= "\"
                     For Each f In _allEntries
                         ' Trova tutti i file nella cartella selezionata
                         If NormalizeLogicalPath(f.Name).StartsWith(folderPath, StringComparison.OrdinalIgnoreCase) Then
@@ -1172,7 +1184,9 @@ Public Class fArchContent
 
             ' Replaces the designer's Courier New font on every update. The 28-pixel label holds
             ' the two lines below.
+            Dim oldFont As Font = lblInfo.Font
             lblInfo.Font = New Font("Consolas", 8)
+            oldFont.Dispose()
             lblInfo.Text = line & vbCrLf & line2
 
         Catch ex As Exception

@@ -104,8 +104,8 @@ Module mFunctions
         Dim workingArea As Rectangle = Screen.PrimaryScreen.WorkingArea
         ' Centres on the primary screen's working area: 1920x1040 with a 486x275 form gives 717,
         ' 382.
-        Dim posX As Integer = (workingArea.Width - frm.Width) \ 2
-        Dim posY As Integer = (workingArea.Height - frm.Height) \ 2
+        Dim posX As Integer = workingArea.Left + (workingArea.Width - frm.Width) \ 2
+        Dim posY As Integer = workingArea.Top + (workingArea.Height - frm.Height) \ 2
         ' SWP_NOSIZE makes the width and height arguments ignored, so only z-order and position
         ' change.
         SetWindowPos(frm.Handle, hWndAlign, posX, posY, frm.Width, frm.Height, SWP_NOSIZE Or SWP_NOACTIVATE Or SWP_SHOWWINDOW)

@@ -5,8 +5,9 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' fArchContent on an archive holding top/in/a.txt, top/in/sub/b.txt (stored under their full
-''' paths, as the file dialog gives them) and r.txt at the root, opened through its archive button.
+''' fArchContent on an archive holding top/in/a.txt, top/in/sub/b.txt, top/inside.txt (stored under
+''' their full paths, as the file dialog gives them) and r.txt at the root, opened through its archive
+''' button.
 ''' </summary>
 Public Class ArchContentTests
     Implements IDisposable
@@ -20,6 +21,7 @@ Public Class ArchContentTests
         Directory.CreateDirectory(Path.Combine(_dir, "top", "in", "sub"))
         File.WriteAllText(Path.Combine(_dir, "top", "in", "a.txt"), "a")
         File.WriteAllText(Path.Combine(_dir, "top", "in", "sub", "b.txt"), "b")
+        File.WriteAllText(Path.Combine(_dir, "top", "inside.txt"), "i")
         File.WriteAllText(Path.Combine(_dir, "r.txt"), "r")
         Dim c As New EncryptedContainer()
         c.CreateContainer(_archive, 2 * 1024 * 1024, "secret", 8388608, False)
@@ -69,6 +71,14 @@ Public Class ArchContentTests
     End Sub
 
     <Fact>
+    Public Sub ArchiveDialogMasksBothPasswords()
+        Using manager As New BunkerManagerForm()
+            Assert.NotEqual(ControlChars.NullChar, manager.txtPwd.PasswordChar)
+            Assert.NotEqual(ControlChars.NullChar, manager.txtPwdConf.PasswordChar)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SearchRebuildsTheMatchesFolders()
         _answers.Click(_form.cmdArchOpt)
         _form.txtSearch.Text = "B.TXT"
@@ -96,6 +106,17 @@ Public Class ArchContentTests
         Dim extracted As String() = Directory.GetFiles(_answers.Folder, "*", SearchOption.AllDirectories)
         Assert.Equal({"a.txt", "b.txt"}, extracted.Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n))
         Assert.Equal("b", File.ReadAllText(Path.Combine(_answers.Folder, _dir.TrimStart("/"c), "top", "in", "sub", "b.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub DecliningTheRootDeletesNothing()
+        _answers.Click(_form.cmdArchOpt)
+        _form.chkTvSelected.Checked = True
+        NodeAt("").Checked = True
+        _answers.Refuse = "You selected the root"
+        _answers.Click(_form.cmdDelSel)
+        Assert.StartsWith(_answers.Refuse, _answers.Messages.Last())
+        Assert.Equal("sub", NodeAt(_dir & "/top/in/sub").Text)
     End Sub
 
 End Class

@@ -122,6 +122,38 @@ Public Class ContainerTests
     End Sub
 
     <Fact>
+    Public Sub StoppedAddKeepsOnlyAFreeSlot()
+        ' A stop ends the copy after its first 256 KiB block.
+        Dim c As EncryptedContainer = CreateAndOpen("p.fbkr", 2 * MB, 0)
+        c.StopProcess = True
+        Added(c, "part.bin", 300001)
+        Assert.Empty(c.ListFiles())
+        c.StopProcess = False
+        Added(c, "whole.bin", 300001)
+        Assert.Equal(1048576L, c.ListFiles().Single().Offset)
+        Assert.Empty(_errors)
+    End Sub
+
+    <Fact>
+    Public Sub HeaderPastItsAreaIsNotWritten()
+        ' About 250 entries with 4,000-character names fill the 1 MiB header area.
+        Dim c As EncryptedContainer = CreateAndOpen("h.fbkr", 2 * MB)
+        Dim first As String = Added(c, "first.bin", 5000)
+        c.Update()
+        Dim empty As String = NewFile("empty.bin", 0)
+        For i As Integer = 1 To 300
+            c.AddFile(empty, i & New String("n"c, 4000))
+        Next
+        Assert.False(c.CompaqArchive(c, CreateAndOpen("h.defrag.fbkr", 2 * MB)))
+        c.Update()
+        Assert.Equal({"I/O error while saving archive header.", "I/O error while saving archive header."}, _errors)
+        c.CloseContainer()
+        Assert.True(c.OpenContainer(c.PathArchive, "secret"))
+        c.ExtractFileToDisk(first, first & ".out")
+        Assert.Equal(File.ReadAllBytes(first), File.ReadAllBytes(first & ".out"))
+    End Sub
+
+    <Fact>
     Public Sub FolderIsAddedRecursively()
         Dim top As String = Path.Combine(_dir, "top")
         Dim files As String() = {NewFile("top/a.txt", 3), NewFile("top/in/b.txt", 4), NewFile("top/in/sub/c.txt", 5)}

@@ -3,13 +3,15 @@ Imports System.Reflection
 ''' <summary>
 ''' Answers the modal windows that a click opens, as a user would: the archive dialog gets a path
 ''' and a password and its OPEN button, a folder dialog gets a folder and OK, a message box is read
-''' and answered Yes or OK. Mono keeps its dialogs among Application.OpenForms.
+''' and answered Yes or OK, or No where it starts with Refuse. Mono keeps its dialogs among
+''' Application.OpenForms.
 ''' </summary>
 Friend Class ModalAnswers
 
     Public ArchivePath As String
     Public Password As String
     Public Folder As String
+    Public Refuse As String
     Public ReadOnly Messages As New List(Of String)
 
     Public Sub Click(button As Button)
@@ -31,7 +33,7 @@ Friend Class ModalAnswers
                 manager.cmdOpenArchFName.PerformClick()
             ElseIf f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.DialogResult = If(Messages.Last().EndsWith("?"), DialogResult.Yes, DialogResult.OK)
+                f.DialogResult = If(Refuse IsNot Nothing AndAlso Messages.Last().StartsWith(Refuse), DialogResult.No, If(Messages.Last().EndsWith("?"), DialogResult.Yes, DialogResult.OK))
             ElseIf f.GetType().Name = "DialogForm" Then
                 Dim folderDialog = TryCast(f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), FolderBrowserDialog)
                 folderDialog.SelectedPath = Folder
