@@ -141,7 +141,7 @@ Public Class EncryptedContainer
             If totalDataSpace <= 0 OrElse _headerEntries.Count = 0 Then Return 0.0
 
             ' Initializations
-            Dim freeSpace As Long = 0
+            Dim activeSpace As Long = 0
             Dim activeCount As Integer = 0
             Dim totalCount As Integer = 0
 
@@ -152,8 +152,7 @@ Public Class EncryptedContainer
                     totalCount += 1
                     If fe.State = EntryState.Active Then
                         activeCount += 1
-                        ' freeSpace sums the allocation of Active entries, not of Deleted ones.
-                        freeSpace += fe.AllocLength
+                        activeSpace += fe.AllocLength
                     End If
                 End If
             Next
@@ -161,10 +160,10 @@ Public Class EncryptedContainer
             If totalCount = 0 Then Return 0.0
 
             ' Normalize ratios
-            Dim ratioFiles As Double = CDbl(activeCount) / totalCount
+            Dim ratioFiles As Double = activeCount / totalCount
             ' Example: 10 entries, 8 active holding 40 MiB of a 100 MiB used span, give ratioFiles
             ' 0.8 and ratioSpace 0.4.
-            Dim ratioSpace As Double = CDbl(freeSpace) / totalDataSpace
+            Dim ratioSpace As Double = activeSpace / totalDataSpace
 
             ' Difference and application of the sigmoid
             Dim diff As Double = Math.Abs(ratioFiles - ratioSpace)
