@@ -225,7 +225,6 @@ Public Class EncryptedContainer
         ' - bObfuscate = False: _isObfuscated = False
         ' - bObfuscate = True:  _isObfuscated = True and the data area is overwritten with random bytes
         Dim bw As BinaryWriter = Nothing
-        Dim aesCtr As AesCtrCryptoStream = Nothing
         Try
             ' 1) Calculate the header size based on the capacity
             _headerSize = CalcHeaderSize(sizeBytes)
@@ -263,9 +262,9 @@ Public Class EncryptedContainer
 
             ' 4) Prepare the salt and header CTR IV in plaintext
             Dim salt(15) As Byte
-            Dim ctrQuick(15) As Byte
+            Dim headerCtr(15) As Byte
             RandomNumberGenerator.Fill(salt)
-            RandomNumberGenerator.Fill(ctrQuick)
+            RandomNumberGenerator.Fill(headerCtr)
 
             ' 5) Write the header in plaintext (BOOT_SIZE)
             bw = New BinaryWriter(_fs, System.Text.Encoding.UTF8, True)
@@ -276,12 +275,12 @@ Public Class EncryptedContainer
             bw.Write(VERSION)            ' UInt32
             bw.Write(_headerSize)        ' Int64
             bw.Write(salt)               ' Byte[16]
-            bw.Write(ctrQuick)           ' Byte[16]
+            bw.Write(headerCtr)          ' Byte[16]
             bw.Flush()
 
             ' 6) Derive masterKey and save header CTR
             _masterKey = DeriveKey(password, salt, 32)
-            _headerCtr = ctrQuick
+            _headerCtr = headerCtr
             ' 6.1) Set the obfuscation flag
             '      _isObfuscated: True  -> the data area is filled with random data
             '                     False -> the data area is left as is
@@ -324,10 +323,6 @@ Public Class EncryptedContainer
             If bw IsNot Nothing Then
                 Try : bw.Close() : Catch : End Try
                 bw = Nothing
-            End If
-            If aesCtr IsNot Nothing Then
-                Try : aesCtr.Dispose() : Catch : End Try
-                aesCtr = Nothing
             End If
         End Try
     End Sub
@@ -776,7 +771,7 @@ Public Class EncryptedContainer
         Dim aesCtr As AesCtrCryptoStream = Nothing
         ' IMPORTANT: _fs (container stream) must remain open
 
-        Dim destexe As String
+        Dim destFile As String
         Dim Name As String = Path.GetFileName(logicalName)
         Try
             ' 1) Locate the entry in headerEntries
@@ -787,17 +782,17 @@ Public Class EncryptedContainer
             End If
 
             ' 2) Build destination file path
-            destexe = BuildDestPath(logicalName, destinationPath)
+            destFile = BuildDestPath(logicalName, destinationPath)
             ' BuildDestPath creates any missing folders under destinationPath before the file is
             ' opened.
-            If String.IsNullOrEmpty(destexe) Then
+            If String.IsNullOrEmpty(destFile) Then
                 RaiseEvent ArchiveError("Invalid destination path for extraction.", New IOException("Destination path is invalid."))
                 Return
             End If
 
             ' 3) Open destination stream in write mode
             fs = New FileStream(
-            destexe, FileMode.Create, FileAccess.Write,
+            destFile, FileMode.Create, FileAccess.Write,
             FileShare.None, DEF_IO_BUFFER,
             FileOptions.SequentialScan
         )
@@ -828,7 +823,7 @@ Public Class EncryptedContainer
                 remaining -= read
                 RaiseEvent FileStatus(destinationPath, Name, fe.Length, remaining, "EXT")
                 mFunctions.WaitForProcess(1)
-                ' A stop leaves a truncated file at destexe. FileMode.Create has already replaced
+                ' A stop leaves a truncated file at destFile. FileMode.Create has already replaced
                 ' any earlier file there.
                 If b_stop_process Then Exit While
 
