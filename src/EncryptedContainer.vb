@@ -341,7 +341,6 @@ Public Class EncryptedContainer
                 End Try
                 Return
             End If
-            Dim s = _fs
             ' Calculate the total data size (remaining bytes to process)
             Dim totalDataSpace As Long = _totalSize - _dataStart
             If totalDataSpace <= 0 Then
@@ -350,7 +349,7 @@ Public Class EncryptedContainer
             End If
 
             ' Position the stream at the start of the data area (right after the header)
-            s.Position = _dataStart
+            _fs.Position = _dataStart
 
             ' Create a buffer to contain the random data.
             ' The buffer is used to write random data in blocks.
@@ -366,14 +365,14 @@ Public Class EncryptedContainer
                 System.Security.Cryptography.RandomNumberGenerator.Fill(buffer.AsSpan(0, currentBlock))
                 ' Write random data to the stream at the current position.
                 Try
-                    s.Write(buffer, 0, currentBlock)
+                    _fs.Write(buffer, 0, currentBlock)
                 Catch ex As Exception
                     RaiseEvent ArchiveError("Write failed during obfuscation.", ex)
                     ' The most secure solution to rollback the mismanagement that occurred at the OS level is to close the file,
                     Status = 0
                     Try
-                        s.Flush()
-                        s.Close()
+                        _fs.Flush()
+                        _fs.Close()
                     Catch
                     End Try
                     _fs = Nothing
