@@ -1325,7 +1325,6 @@ Public Class fArchContent
                         ' It's a folder, add it and its contents
                         If targetNode IsNot Nothing AndAlso targetNode.Tag IsNot Nothing Then
 
-                            Dim targetPath As String = CStr(targetNode.Tag)
                             _bunker.AddFileAndFolders(item)
 
                         Else
@@ -1337,7 +1336,6 @@ Public Class fArchContent
 
                         ' Drag file into root if no target node
                         If targetNode IsNot Nothing AndAlso targetNode.Tag IsNot Nothing Then
-                            Dim targetPath As String = CStr(targetNode.Tag)
                             _bunker.AddFile(item, item)
                         Else
                             _bunker.AddFile(item, item)
@@ -1384,15 +1382,15 @@ Public Class fArchContent
 
         ' Topmost is turned off while the modal manager dialog is shown, so the dialog is not kept
         ' behind this form. It is then restored from chkOnTop.
-        Dim cfnam As BunkerManagerForm = New BunkerManagerForm()
-        cfnam.ShowDialog()
+        Dim managerForm As BunkerManagerForm = New BunkerManagerForm()
+        managerForm.ShowDialog()
 
         ' If the dialog leaves either value empty, OpenArchive and LoadArchive return at their
         ' guards.
-        arch_file_name = cfnam.arch_file_name
-        arch_file_password = cfnam.arch_file_password
+        arch_file_name = managerForm.arch_file_name
+        arch_file_password = managerForm.arch_file_password
 
-        cfnam = Nothing
+        managerForm = Nothing
 
         ' Restore always on top status
         mFunctions.AlwaysOnTop(Me, bOnTop, False)
