@@ -1613,12 +1613,12 @@ EndReturn:
         End Try
     End Function
 
-    Public Function GetUsageInfo() As (Total As Long, [Used] As Long, [Free] As Long, Current As Long)
+    Public Function GetUsageInfo() As (Total As Long, Used As Long, Free As Long, Current As Long)
         ' 1) Capacità totale e usata della data area (ignora header + BOOT_SIZE)
         Dim Total As Long = Math.Max(0L, _totalSize - _dataStart)
         ' Clamped to 0..Total in case _dataEndUsed lies outside the data area.
-        Dim [Used] As Long = Math.Max(0L, Math.Min(_dataEndUsed - _dataStart, Total))
-        Dim Free As Long = Total - [Used]
+        Dim Used As Long = Math.Max(0L, Math.Min(_dataEndUsed - _dataStart, Total))
+        Dim Free As Long = Total - Used
 
         ' 2) Spazio riutilizzabile (Current): somma dei blocchi Deleted
         '    più la coda libera finale della data area.
@@ -1633,12 +1633,12 @@ EndReturn:
         Next
 
         ' Aggiunge eventuale "coda" libera finale (non ancora utilizzata mai)
-        Dim freeTail As Long = Total - [Used]
+        Dim freeTail As Long = Total - Used
         ' freeTail always equals Free.
         If freeTail > 0 Then
             Current += freeTail
         End If
-        Return (Total, [Used], [Free], Current)
+        Return (Total, Used, Free, Current)
     End Function
 
 

@@ -1165,10 +1165,11 @@ Public Class fArchContent
 
             ' Get info about archive disk space
             Dim info = _bunker.GetUsageInfo()
-            ' Item1 is the total, Item2 the used and Item4 the free space; Item3 is not read.
-            Dim spaceTotal As Long = info.Item1
-            Dim spaceUsed As Long = info.Item2
-            Dim spaceFree As Long = info.Item4
+            ' Free is shown as Current, the never-used tail plus the Deleted slots; info.Free is
+            ' not read.
+            Dim spaceTotal As Long = info.Total
+            Dim spaceUsed As Long = info.Used
+            Dim spaceFree As Long = info.Current
             Dim totalFiles = _bunker.FileCount
             Dim fragm As Double = _bunker.FragmentationPercent
 
