@@ -202,7 +202,7 @@ Module mFunctions
   End Sub
 
   REM Apre documenti con software esterni
-  Public Function ShellDoc(sFile As String, Optional ShowMode As Integer = 1) As Long
+  Public Function ShellDoc(sFile As String, Optional ShowMode As Integer = SW_SHOWNORMAL) As Long
 
     Dim lngSuccess As IntPtr
 
